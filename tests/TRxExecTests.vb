@@ -97,7 +97,7 @@ Public Class TRxExecTests
         For Each strTerminal As String In strTerminals
             Dim strLog As String = Path.Combine(strTerminal, "TRxConsole.log")
             Dim dtEnd As Date = Date.Now.AddSeconds(30)
-            Do Until File.Exists(strLog) OrElse Date.Now > dtEnd
+            Do Until (File.Exists(strLog) AndAlso New FileInfo(strLog).Length > 0) OrElse Date.Now > dtEnd
                 Threading.Thread.Sleep(100)
             Loop
             Assert.Equal("Read 2 lines of PLST.csv in " & strTerminal, File.ReadAllText(strLog).Trim())
