@@ -42,7 +42,7 @@ Module TRxExec
 
             If strSwitch = "/" Then
                 strDest = strSwitch
-            ElseIf strSwitch = " " Then
+            ElseIf strSwitch = " " AndAlso strDest <> Nothing Then
                 If iSwitchCount = 1 Then
                     strPLUFileName = strDest.Replace("/", "")
                     strDest = Nothing
@@ -60,7 +60,7 @@ Module TRxExec
                     strDest = Nothing
                     iSwitchCount = iSwitchCount + 1
                 End If
-            Else
+            ElseIf strSwitch <> " " Then
                 strDest = strDest & strSwitch
             End If
         Next
@@ -116,7 +116,8 @@ Module TRxExec
             Directory.SetCurrentDirectory(Path.GetDirectoryName(srtFiles) + "\")
             Dim myProcess As New Process
             myProcess.StartInfo.UseShellExecute = False
-            myProcess = Process.Start("TRxConsole.exe")
+            myProcess.StartInfo.FileName = srtFiles
+            myProcess.Start()
             Directory.SetCurrentDirectory(strTemp + "\")
         Next
         Environment.Exit(0)

@@ -51,6 +51,7 @@ Public Class TRxExecTests
     <Theory>
     <InlineData("/prices.txt /x", "Invalid switch")>
     <InlineData("/prices.txt", "Invalid switch")>
+    <InlineData("""/prices.txt  /y""", "Invalid switch")>
     <InlineData("/missing.txt /y", "PLU File not found")>
     Public Sub RefusesMistakes(strArguments As String, strMessage As String)
         Lay("a/keep.txt")
