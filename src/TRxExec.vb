@@ -110,13 +110,13 @@ Module TRxExec
             Console.WriteLine(ex.Message.ToString)
         End Try
         strTemp = CurDir()
-        For Each srtFiles As String In My.Computer.FileSystem.GetFiles((CurDir() + "\"), FileIO.SearchOption.SearchAllSubDirectories, "TRxConsole.exe")
+        For Each strFile As String In My.Computer.FileSystem.GetFiles((CurDir() + "\"), FileIO.SearchOption.SearchAllSubDirectories, "TRxConsole.exe")
             ' Each TRxConsole.exe runs with its own folder as the working directory, and the
             ' directory is restored before the next one.
-            Directory.SetCurrentDirectory(Path.GetDirectoryName(srtFiles) + "\")
+            Directory.SetCurrentDirectory(Path.GetDirectoryName(strFile) + "\")
             Dim myProcess As New Process
             myProcess.StartInfo.UseShellExecute = False
-            myProcess.StartInfo.FileName = srtFiles
+            myProcess.StartInfo.FileName = strFile
             myProcess.Start()
             Directory.SetCurrentDirectory(strTemp + "\")
         Next
