@@ -31,7 +31,7 @@ Module TRxExec
 
         Dim iSwitchCount As Integer = 1
         Dim iLoop As Integer
-        Dim iSplit As Integer
+        Dim iLine As Integer
         Dim FileIn As StreamReader
         Dim FileOut As StreamWriter
         ' Appending " e" puts a space after the last switch so it gets parsed. For "/prices.txt
@@ -79,14 +79,14 @@ Module TRxExec
         ' Every subfolder at any depth gets a copy, but the current folder does not. The source is
         ' reopened for each one.
         For Each strList As String In My.Computer.FileSystem.GetDirectories((CurDir() + "\"), FileIO.SearchOption.SearchAllSubDirectories, "*")
-            iSplit = 1
+            iLine = 1
             FileIn = New StreamReader(CurDir() + "\" & strPLUFileName)
             ' AppendText adds to an existing file, so the earlier PLST.csv cleanup is what keeps
             ' runs from piling up duplicate lines.
             FileOut = File.AppendText(strList & "\PLST.csv")
             Do While Not FileIn.EndOfStream
                 ' Only the first line counts as the header; /y skips it and /n keeps it.
-                If iSplit = 1 Then
+                If iLine = 1 Then
                     If Not bSwitchEntry Then
                         FileOut.WriteLine(FileIn.ReadLine)
                     Else
@@ -95,12 +95,12 @@ Module TRxExec
                 Else
                     FileOut.WriteLine(FileIn.ReadLine)
                 End If
-                iSplit = iSplit + 1
+                iLine = iLine + 1
             Loop
             FileIn.Close()
             FileOut.Close()
             FileOut.Dispose()
-            iSplit = 1
+            iLine = 1
         Next
         Try
             ' The source is deleted only after all copies exist. A failure is printed but does not
