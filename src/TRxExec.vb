@@ -25,7 +25,7 @@ Module TRxExec
         Dim strSwitch As String = Nothing
         Dim strPLUFileName As String = Nothing
         Dim strDest As String = Nothing
-        Dim strTemp As String
+        Dim strStartDir As String
         Dim strSwitchEntry As String = Nothing
         Dim bSwitchEntry As Boolean = Nothing
 
@@ -109,7 +109,7 @@ Module TRxExec
         Catch ex As Exception
             Console.WriteLine(ex.Message.ToString)
         End Try
-        strTemp = CurDir()
+        strStartDir = CurDir()
         For Each strFile As String In My.Computer.FileSystem.GetFiles((CurDir() + "\"), FileIO.SearchOption.SearchAllSubDirectories, "TRxConsole.exe")
             ' Each TRxConsole.exe runs with its own folder as the working directory, and the
             ' directory is restored before the next one.
@@ -118,7 +118,7 @@ Module TRxExec
             myProcess.StartInfo.UseShellExecute = False
             myProcess.StartInfo.FileName = strFile
             myProcess.Start()
-            Directory.SetCurrentDirectory(strTemp + "\")
+            Directory.SetCurrentDirectory(strStartDir + "\")
         Next
         Environment.Exit(0)
 usage:
