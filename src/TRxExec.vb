@@ -107,7 +107,7 @@ Module TRxExec
             ' stop the launches.
             File.Delete(CurDir() & "\" & strPLUFileName)
         Catch ex As Exception
-            Console.WriteLine(ex.Message.ToString)
+            Console.WriteLine(ex.Message)
         End Try
         strStartDir = CurDir()
         For Each strFile As String In My.Computer.FileSystem.GetFiles((CurDir() + "\"), FileIO.SearchOption.SearchAllSubDirectories, "TRxConsole.exe")
